@@ -244,7 +244,7 @@ Module Module1
         ' Only JsonSerializationException is marked handled, so a member that fails to convert is
         ' skipped and the rest of the roster still loads; any other error still throws and is
         ' caught below.
-        AddHandler serializerSettings.Error, AddressOf HandleDeserializationError
+        serializerSettings.Error = AddressOf HandleDeserializationError
         serializerSettings.MissingMemberHandling = Newtonsoft.Json.MissingMemberHandling.Ignore
 
         Try
@@ -301,7 +301,7 @@ Module Module1
         Dim ResponseRoot As New clsResponseRoot_SeasonStats
 
         Dim serializerSettings As Newtonsoft.Json.JsonSerializerSettings = New Newtonsoft.Json.JsonSerializerSettings()
-        AddHandler serializerSettings.Error, AddressOf HandleDeserializationError
+        serializerSettings.Error = AddressOf HandleDeserializationError
         serializerSettings.MissingMemberHandling = Newtonsoft.Json.MissingMemberHandling.Ignore
 
         Try

@@ -1,0 +1,8 @@
+Namespace My
+
+    Partial Friend Class MyApplication
+        Protected Overrides Sub OnCreateMainForm()
+            Me.MainForm = Global.HockeyTechCMD.frmMain
+        End Sub
+    End Class
+End Namespace
