@@ -334,7 +334,7 @@ Module Module1
     Private Function getJSONFromURL(API_URL As String, ByRef sJSON As String) As Boolean
         Try
             'Create an HttpWebRequest object
-            Dim objHttp As HttpWebRequest = DirectCast(WebRequest.Create(API_URL), HttpWebRequest)
+            Dim objHttp As HttpWebRequest = DirectCast(WebRequest.Create(API_URL.Replace("https://lscluster.hockeytech.com/feed/", My.Settings.FeedURL)), HttpWebRequest)
             objHttp.Method = "GET"
 
             Try

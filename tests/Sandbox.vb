@@ -1,6 +1,7 @@
 ''' <summary>
 ''' One home folder for the whole run: the programs' LocalAppData (export and log) and the window's
-''' user settings land there, not in the user's own folders. Every test shares it, one at a time.
+''' user settings land there, not in the user's own folders. Both programs ask the feed stand-in,
+''' started here on a free port. Every test shares them, one at a time.
 ''' </summary>
 Public Class Sandbox
     Public ReadOnly Home As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
@@ -9,6 +10,17 @@ Public Class Sandbox
     Public Sub New()
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Home)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Home)
+
+        Dim oFreePort As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        oFreePort.Start()
+        Dim iPort As Integer = CType(oFreePort.LocalEndpoint, Net.IPEndPoint).Port
+        oFreePort.Stop()
+        HockeyTechFeed.Feed.Start(iPort)
+        Dim sFeedURL As String = "http://127.0.0.1:" & iPort & "/feed/"
+
+        Dim sConfig As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HockeyTechCMD.exe.config")
+        File.WriteAllText(sConfig, Text.RegularExpressions.Regex.Replace(File.ReadAllText(sConfig), "<value>.*</value>", "<value>" & sFeedURL & "</value>"))
+        Global.HockeyTechCMD.My.MySettings.Default("FeedURL") = sFeedURL
     End Sub
 
     ''' <summary>

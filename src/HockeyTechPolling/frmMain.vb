@@ -548,7 +548,7 @@ Public Class frmMain
 
     Private Async Function getJSONFromURL(ByVal API_URL As String) As Task(Of String)
         Try
-            Dim oWebRequest As HttpWebRequest = DirectCast(WebRequest.Create(API_URL), HttpWebRequest)
+            Dim oWebRequest As HttpWebRequest = DirectCast(WebRequest.Create(API_URL.Replace("https://lscluster.hockeytech.com/feed/", My.Settings.FeedURL)), HttpWebRequest)
             oWebRequest.Method = "GET"
 
             Try

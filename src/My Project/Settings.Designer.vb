@@ -10,6 +10,14 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        ' The feed's base address; getJSONFromURL sends each request there.
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("https://lscluster.hockeytech.com/feed/")>
+        Public ReadOnly Property FeedURL() As String
+            Get
+                Return CType(Me("FeedURL"), String)
+            End Get
+        End Property
     End Class
 
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
