@@ -111,12 +111,13 @@ Module Module1
 
         'Now we have the JSON...Lets create an object
         Dim ResponseRoot As New clsResponseRoot_Leaders
-        ' A parse failure is swallowed and ResponseRoot keeps the instance created above; a body
+        ' A parse failure is logged and ResponseRoot keeps the instance created above; a body
         ' of literal null makes it Nothing, which the checks below allow for.
         Try
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
         Catch ex As Exception
             Dim sMsg As String = ex.Message
+            LOG("Error parsing JSON: " & sMsg)
         End Try
 
 
@@ -156,6 +157,7 @@ Module Module1
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
         Catch ex As Exception
             Dim sMsg As String = ex.Message
+            LOG("Error parsing JSON: " & sMsg)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -195,6 +197,7 @@ Module Module1
             obj = JsonConvert.DeserializeObject(Of clsResponseRoot_League)(sJSON)
         Catch ex As Exception
             Dim sMsg As String = ex.Message
+            LOG("Error parsing JSON: " & sMsg)
         End Try
 
         If Not obj Is Nothing Then
@@ -251,6 +254,7 @@ Module Module1
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Roster)(sJSON, serializerSettings)
         Catch ex As Exception
             Dim sMsg As String = ex.Message
+            LOG("Error parsing JSON: " & sMsg)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -308,6 +312,7 @@ Module Module1
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_SeasonStats)(sJSON, serializerSettings)
         Catch ex As Exception
             Dim sMsg As String = ex.Message
+            LOG("Error parsing JSON: " & sMsg)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -337,9 +342,10 @@ Module Module1
             Dim objHttp As HttpWebRequest = DirectCast(WebRequest.Create(API_URL.Replace("https://lscluster.hockeytech.com/feed/", My.Settings.FeedURL)), HttpWebRequest)
             objHttp.Method = "GET"
 
+            Dim objWebResponse As HttpWebResponse = Nothing
             Try
                 Dim objResponseStream As Stream
-                Dim objWebResponse As HttpWebResponse = DirectCast(objHttp.GetResponse(), HttpWebResponse)
+                objWebResponse = DirectCast(objHttp.GetResponse(), HttpWebResponse)
                 Dim sResponseStream As String = ""
 
                 If objWebResponse.StatusCode = HttpStatusCode.OK Then
@@ -370,6 +376,7 @@ Module Module1
                     Return False
                 End If
             Catch ex As Exception
+                If Not objWebResponse Is Nothing Then objWebResponse.Close()
                 If Not ex.Message Is Nothing Then
                     LOG("getJSONFromURL: " & ex.Message.ToString)
                 End If
@@ -486,8 +493,8 @@ Module Module1
 
 #Region "Xml"
     ''' <summary>
-    ''' The serializer is built from the runtime type of cls; any failure gives False with nothing
-    ''' logged, and an existing file at xmlPath is replaced.
+    ''' The serializer is built from the runtime type of cls; any failure gives False, a failed write
+    ''' is logged, and an existing file at xmlPath is replaced.
     ''' </summary>
     Public Function SerializeXmlData(xmlPath As String, cls As Object) As Boolean
         Dim oXmlSerializer As Xml.Serialization.XmlSerializer = Nothing
@@ -514,7 +521,7 @@ Module Module1
                         bSuccess = True
                     End Using
                 Catch ex As Exception
-                    'we really did nothing about an error
+                    LOG("SerializeXmlData: " & ex.Message)
                 End Try
             End If
         End If

@@ -320,6 +320,7 @@ Public Class frmMain
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
             Catch ex As Exception
                 Dim sMessage As String = ex.Message
+                Me.LOG("Error parsing JSON: " & sMessage)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -368,6 +369,7 @@ Public Class frmMain
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
             Catch ex As Exception
                 Dim sMessage As String = ex.Message
+                Me.LOG("Error parsing JSON: " & sMessage)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -412,6 +414,7 @@ Public Class frmMain
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_League)(sJSON)
             Catch ex As Exception
                 Dim sMessage As String = ex.Message
+                Me.LOG("Error parsing JSON: " & sMessage)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -465,6 +468,7 @@ Public Class frmMain
             odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Roster)(sJSON, odJsonSerializerSettings)
         Catch ex As Exception
             Dim sMessage As String = ex.Message
+            Me.LOG("Error parsing JSON: " & sMessage)
         End Try
 
         If odResponseRoot IsNot Nothing AndAlso
@@ -534,6 +538,7 @@ Public Class frmMain
             odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_SeasonStats)(sJSON, odJsonSerializerSettings)
         Catch ex As Exception
             Dim sMessage As String = ex.Message
+            Me.LOG("Error parsing JSON: " & sMessage)
         End Try
 
         If odResponseRoot IsNot Nothing AndAlso
