@@ -116,8 +116,7 @@ Module Module1
         Try
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            LOG("Error parsing JSON: " & sMsg)
+            LOG("Error parsing JSON: " & ex.Message)
         End Try
 
 
@@ -156,8 +155,7 @@ Module Module1
         Try
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            LOG("Error parsing JSON: " & sMsg)
+            LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -196,8 +194,7 @@ Module Module1
         Try
             obj = JsonConvert.DeserializeObject(Of clsResponseRoot_League)(sJSON)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            LOG("Error parsing JSON: " & sMsg)
+            LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If Not obj Is Nothing Then
@@ -253,8 +250,7 @@ Module Module1
         Try
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_Roster)(sJSON, serializerSettings)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            LOG("Error parsing JSON: " & sMsg)
+            LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -271,8 +267,7 @@ Module Module1
 
                             ' The id is the name followed by the player_id in brackets, e.g. name
                             ' "A. Player" with player_id "42" gives "A. Player[42]".
-                            Dim sLaunchPadPlayerID As String = svt.name & "[" & svt.player_id & "]"
-                            svt.LaunchPadRosterId = sLaunchPadPlayerID
+                            svt.LaunchPadRosterId = svt.name & "[" & svt.player_id & "]"
                             ExportHTS.HomeRoster.Add(svt)
                         Next
 
@@ -311,8 +306,7 @@ Module Module1
         Try
             ResponseRoot = JsonConvert.DeserializeObject(Of clsResponseRoot_SeasonStats)(sJSON, serializerSettings)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            LOG("Error parsing JSON: " & sMsg)
+            LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If Not ResponseRoot Is Nothing Then
@@ -378,13 +372,13 @@ Module Module1
             Catch ex As Exception
                 If Not objWebResponse Is Nothing Then objWebResponse.Close()
                 If Not ex.Message Is Nothing Then
-                    LOG("getJSONFromURL: " & ex.Message.ToString)
+                    LOG("getJSONFromURL: " & ex.Message)
                 End If
                 Return False
             End Try
         Catch ex As Exception
             If Not ex.Message Is Nothing Then
-                LOG("getJSONFromURL: " & ex.Message.ToString)
+                LOG("getJSONFromURL: " & ex.Message)
             End If
             Return False
         End Try
@@ -440,11 +434,9 @@ Module Module1
 
         If Not args Is Nothing Then
             'Loop through args and locate the one with our proper string
-            Dim sARG As String = ""
             For Each item As String In args
-                sARG = item
-                If sARG.Contains(",") Then
-                    sReturnARG = sARG
+                If item.Contains(",") Then
+                    sReturnARG = item
                     Return True
                 End If
             Next

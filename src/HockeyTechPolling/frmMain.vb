@@ -319,8 +319,7 @@ Public Class frmMain
                 ' returns Nothing. The checks below cover both cases.
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
             Catch ex As Exception
-                Dim sMessage As String = ex.Message
-                Me.LOG("Error parsing JSON: " & sMessage)
+                Me.LOG("Error parsing JSON: " & ex.Message)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -368,8 +367,7 @@ Public Class frmMain
             Try
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Leaders)(sJSON)
             Catch ex As Exception
-                Dim sMessage As String = ex.Message
-                Me.LOG("Error parsing JSON: " & sMessage)
+                Me.LOG("Error parsing JSON: " & ex.Message)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -413,8 +411,7 @@ Public Class frmMain
             Try
                 odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_League)(sJSON)
             Catch ex As Exception
-                Dim sMessage As String = ex.Message
-                Me.LOG("Error parsing JSON: " & sMessage)
+                Me.LOG("Error parsing JSON: " & ex.Message)
             End Try
 
             If odResponseRoot IsNot Nothing AndAlso
@@ -467,8 +464,7 @@ Public Class frmMain
         Try
             odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_Roster)(sJSON, odJsonSerializerSettings)
         Catch ex As Exception
-            Dim sMessage As String = ex.Message
-            Me.LOG("Error parsing JSON: " & sMessage)
+            Me.LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If odResponseRoot IsNot Nothing AndAlso
@@ -494,8 +490,7 @@ Public Class frmMain
 
                     ' For example, name "Smith" and player_id "1234" give "Smith[1234]". This uses
                     ' player_id as received, while the stats URL uses a trimmed, lower-cased copy.
-                    Dim sLaunchPadRosterId As String = odRosterPlayer.name & "[" & odRosterPlayer.player_id & "]"
-                    odRosterPlayer.LaunchPadRosterId = sLaunchPadRosterId
+                    odRosterPlayer.LaunchPadRosterId = odRosterPlayer.name & "[" & odRosterPlayer.player_id & "]"
                     Me.ExportHTS.HomeRoster.Add(odRosterPlayer)
 
                     iCount += 1
@@ -537,8 +532,7 @@ Public Class frmMain
         Try
             odResponseRoot = Newtonsoft.Json.JsonConvert.DeserializeObject(Of clsResponseRoot_SeasonStats)(sJSON, odJsonSerializerSettings)
         Catch ex As Exception
-            Dim sMessage As String = ex.Message
-            Me.LOG("Error parsing JSON: " & sMessage)
+            Me.LOG("Error parsing JSON: " & ex.Message)
         End Try
 
         If odResponseRoot IsNot Nothing AndAlso
@@ -578,13 +572,13 @@ Public Class frmMain
                 End Using
             Catch ex As Exception
                 If ex.Message IsNot Nothing Then
-                    Me.LOG("getJSONFromURL: " & ex.Message.ToString)
+                    Me.LOG("getJSONFromURL: " & ex.Message)
                 End If
                 Return String.Empty
             End Try
         Catch ex As Exception
             If ex.Message IsNot Nothing Then
-                Me.LOG("getJSONFromURL: " & ex.Message.ToString)
+                Me.LOG("getJSONFromURL: " & ex.Message)
             End If
             Return String.Empty
         End Try
