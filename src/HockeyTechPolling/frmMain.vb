@@ -558,11 +558,11 @@ Public Class frmMain
                     If oWebResponse.StatusCode = HttpStatusCode.OK Then
                         Using oStream As IO.Stream = oWebResponse.GetResponseStream()
                             Using oStreamReader As New IO.StreamReader(oStream)
-                                Dim sString As String = Await oStreamReader.ReadToEndAsync()
+                                Dim sJSON As String = Await oStreamReader.ReadToEndAsync()
                                 ' An empty or whitespace-only body falls through to the final
                                 ' Return, and callers treat String.Empty as a failed request.
-                                If sString IsNot Nothing AndAlso sString.Trim <> "" Then
-                                    Return sString
+                                If sJSON IsNot Nothing AndAlso sJSON.Trim <> "" Then
+                                    Return sJSON
                                 End If
                             End Using
                         End Using
